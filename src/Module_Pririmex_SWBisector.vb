@@ -154,7 +154,7 @@ Module Module_Pririmex_SWBisector
 
         Finally
             ' Only the last segment created in the loop is still referenced here.
-            If swSketchSeg2 IsNot Nothing Then
+            If swSketchSeg2 IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(swSketchSeg2) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(swSketchSeg2)
                 swSketchSeg2 = Nothing
             End If
@@ -162,17 +162,17 @@ Module Module_Pririmex_SWBisector
             ' relation has been added.
             If selArray IsNot Nothing Then
                 For i As Integer = 0 To selArray.Length - 1
-                    If selArray(i) IsNot Nothing Then
+                    If selArray(i) IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(selArray(i)) Then
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(selArray(i))
                         selArray(i) = Nothing
                     End If
                 Next i
             End If
-            If swSketchMgr IsNot Nothing Then
+            If swSketchMgr IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(swSketchMgr) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(swSketchMgr)
                 swSketchMgr = Nothing
             End If
-            If swSelMgr IsNot Nothing Then
+            If swSelMgr IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(swSelMgr) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
                 swSelMgr = Nothing
             End If

@@ -5,6 +5,9 @@
 Namespace SolidWorks.Interop.sldworks
     Public Class SldWorks
         Private ActiveModel As ModelDoc2
+        Private Callbacks As Object
+        ' Each menu item added: document type, text and callback name.
+        Private ReadOnly MenuItems As New List(Of Tuple(Of Integer, String, String))
 
         Public ReadOnly Property ActiveDoc As Object
             Get
@@ -17,6 +20,31 @@ Namespace SolidWorks.Interop.sldworks
             ActiveModel = New ModelDoc2(swDocumentTypes_e.swDocPART)
             Return ActiveModel
         End Function
+
+        Public Function SetAddinCallbackInfo2(ByVal ModuleHandle As Long, ByVal AddinCallbacks As Object, ByVal Cookie As Integer) As Boolean
+            Callbacks = AddinCallbacks
+            Return True
+        End Function
+
+        Public Function AddMenuItem5(ByVal DocumentType As Integer, ByVal Cookie As Integer, ByVal MenuItem As String, ByVal Position As Integer, _
+                                     ByVal MenuCallback As String, ByVal MenuEnableMethod As String, ByVal HintString As String, ByVal ImageList As Object) As Integer
+            MenuItems.Add(Tuple.Create(DocumentType, MenuItem, MenuCallback))
+            Return MenuItems.Count - 1
+        End Function
+
+        Public Function RemoveMenu(ByVal DocType As Integer, ByVal MenuItemString As String, ByVal CallbackFcnAndModule As String) As Boolean
+            Return MenuItems.RemoveAll(Function(m) m.Item1 = DocType AndAlso m.Item2 = MenuItemString) > 0
+        End Function
+
+        ''' <summary>
+        ''' The host's part when the user picks a menu item: the callback that the item names for
+        ''' the active document's type is called on the registered callback object.
+        ''' </summary>
+        Public Sub PickMenuItem(ByVal MenuItem As String)
+            For Each m In MenuItems.FindAll(Function(i) i.Item1 = ActiveModel.GetType() AndAlso i.Item2 = MenuItem)
+                CallByName(Callbacks, m.Item3, CallType.Method)
+            Next
+        End Sub
     End Class
 
     Public Class ModelDoc2
