@@ -810,11 +810,11 @@ Module Module_Pririmex_SWBisector
         If Flag0 = 1 Then
             angleBA = Math.PI - angleBA
             If Line_length = 1 Then
-                lin1_va = p_kyori2x
-                lin1_vb = p_kyori2y
+                lin1_va = lin1.x2 - pa1.x
+                lin1_vb = lin1.y2 - pa1.y
             Else
-                lin1_va = p_kyori1x
-                lin1_vb = p_kyori1y
+                lin1_va = lin1.x1 - pa1.x
+                lin1_vb = lin1.y1 - pa1.y
             End If
         End If
         degBA = angleBA / Math.PI
@@ -856,8 +856,9 @@ Module Module_Pririmex_SWBisector
         ' If the ray misses the start chord between its ends, lin1 is reversed and both chords are
         ' rebuilt.
         If IsInnerPT(INTP1, seiten1) = False Then
-            ' lin1 is a Point2Class reference, so this swap also reverses the caller's line. In
-            ' Getbisector_3 the calls run in array order, so the later calls see the swapped ends.
+            ' The swap works on a copy, so the caller's line and Getbisector_3's later calls keep
+            ' the ends as given.
+            lin1 = New Point2Class With {.x1 = lin1.x1, .y1 = lin1.y1, .x2 = lin1.x2, .y2 = lin1.y2}
             Dim xw As Double = lin1.x1
             Dim yw As Double = lin1.y1
             lin1.x1 = lin1.x2
