@@ -105,6 +105,7 @@ Module Module_Pririmex_SWBisector
             If BiVector Is Nothing Then
                 Exit Sub
             End If
+            WriteTempFile(BiVector)
             swSketchMgr = swModel.SketchManager
             For i As Integer = 0 To BiVector.Length - 1
 

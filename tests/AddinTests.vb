@@ -35,6 +35,21 @@ Public Class AddinTests
     End Sub
 
     <Theory>
+    <InlineData("1", True)>
+    <InlineData("0", False)>
+    Public Sub DebugSettingWritesTheDrawnSegmentsInMillimeters(ByVal debug As String, ByVal written As Boolean)
+        Dim csv As String = IO.Path.GetTempPath() & "Pririmex_SWBisector.csv"
+        IO.File.Delete(csv)
+        SaveSetting("Pririmex_SWBisector", "settings", "Debug", debug)
+        BisectTwoLines()
+        Assert.Equal(written, IO.File.Exists(csv))
+        If Not written Then Exit Sub
+        Dim row As String = Assert.Single(IO.File.ReadAllLines(csv))
+        Dim mm() As Double = row.Split(","c).Select(Function(v) Double.Parse(v)).ToArray()
+        Assert.Equal({0, 0, 6.667, 6.667}, mm.Select(Function(v) Math.Round(v, 3)))
+    End Sub
+
+    <Theory>
     <InlineData("nothing selected", "図形が選択されていません")>
     <InlineData("one line", "現在の選択要素では二等分線が作成できません")>
     <InlineData("three lines", "現在の選択要素では二等分線が作成できません")>
