@@ -1,14 +1,14 @@
 ''' <summary>Runs the add-in as SolidWorks would, on the stand-in.</summary>
 Public Class AddinTests
     ''' <summary>Connects the add-in to a new host and opens a new part document.</summary>
-    Friend Shared Function NewPart(ByRef sw As SldWorks) As ModelDoc2
+    Private Shared Function NewPart(ByRef sw As SldWorks) As ModelDoc2
         sw = New SldWorks
         Call New SWBisectorAddin().ConnectToSW(sw, 1)
         Return sw.NewPart()
     End Function
 
     ''' <summary>Selects two lines sharing the end (0,0) in a 2D sketch and picks the menu item.</summary>
-    Friend Shared Function BisectTwoLines() As Sketch
+    Private Shared Function BisectTwoLines() As Sketch
         Dim sw As SldWorks = Nothing
         Dim doc As ModelDoc2 = NewPart(sw)
         doc.SketchManager.InsertSketch(True)

@@ -9,7 +9,7 @@ Public Class BisectorTests
     End Function
 
     ''' <summary>Each segment as (x1,y1)-(x2,y2) to 4 decimals, joined with a space.</summary>
-    Friend Shared Function Ends(ByVal segs() As Point2Class) As String
+    Private Shared Function Ends(ByVal segs() As Point2Class) As String
         Return String.Join(" ", segs.Select(Function(s) "(" & Num(s.x1) & "," & Num(s.y1) & ")-(" & Num(s.x2) & "," & Num(s.y2) & ")"))
     End Function
 
