@@ -44,19 +44,12 @@ Public Class BisectorTests
     <InlineData(1, 0, 2, 0, 0, 1, 0, 2, "(0.5,0.5)-(1,1)")>
     <InlineData(0, 0, 0, 0.1, -0.1, 0, 0.2, 0, "(0,0)-(0.0667,0.0667) (0,0)-(-0.05,0.05)")>
     <InlineData(0, 0.05, 0, 0.2, -0.1, 0, 0.1, 0, "(0,0)-(0.0667,0.0667) (0,0)-(-0.0667,0.0667)")>
-    Public Sub GetbisectorBuildsTheSegmentsOfEachPattern(ByVal ax1 As Double, ByVal ay1 As Double, ByVal ax2 As Double, ByVal ay2 As Double,
-                                                         ByVal bx1 As Double, ByVal by1 As Double, ByVal bx2 As Double, ByVal by2 As Double,
-                                                         ByVal expected As String)
-        Assert.Equal(expected, Bisect(Line(ax1, ay1, ax2, ay2), Line(bx1, by1, bx2, by2)))
-    End Sub
-
-    <Theory>
     <InlineData(-1, 0, 2, 0, -1, -1, 1, 1, "(0,0)-(-1,-0.4142) (0,0)-(1.4142,0.5858) (0,0)-(0.2426,-0.5858) (0,0)-(-0.1716,0.4142)")>
     <InlineData(-1, 0, 1, 0, 0, -1, 0, 1, "(0,0)-(-0.5,-0.5) (0,0)-(0.5,0.5) (0,0)-(0.5,-0.5) (0,0)-(-0.5,0.5)")>
     <InlineData(0, 0, 0.2, 0.1, 0, 0.1, 0.2, 0, "(0.1,0.05)-(0,0.05) (0.1,0.05)-(0.2,0.05) (0.1,0.05)-(0.1,0.1) (0.1,0.05)-(0.1,0)")>
-    Public Sub GetbisectorGivesFourSegmentsAlongBothBisectorsOfCrossingLines(ByVal ax1 As Double, ByVal ay1 As Double, ByVal ax2 As Double, ByVal ay2 As Double,
-                                                                             ByVal bx1 As Double, ByVal by1 As Double, ByVal bx2 As Double, ByVal by2 As Double,
-                                                                             ByVal expected As String)
+    Public Sub GetbisectorBuildsTheSegmentsOfEachPattern(ByVal ax1 As Double, ByVal ay1 As Double, ByVal ax2 As Double, ByVal ay2 As Double,
+                                                         ByVal bx1 As Double, ByVal by1 As Double, ByVal bx2 As Double, ByVal by2 As Double,
+                                                         ByVal expected As String)
         Assert.Equal(expected, Bisect(Line(ax1, ay1, ax2, ay2), Line(bx1, by1, bx2, by2)))
     End Sub
 
