@@ -854,9 +854,9 @@ Module Module_Pririmex_SWBisector
         seiten2.x2 = lin2.x2
         seiten2.y2 = lin2.y2
         Dim INTP1 As Point3DClass = Interp_lin_lin(rot_line, seiten1)
-        ' If the ray misses the start chord between its ends, lin1 is reversed and both chords are
-        ' rebuilt.
-        If IsInnerPT(INTP1, seiten1) = False Then
+        ' If the ray misses the start chord between its ends, or runs parallel to it and gives no
+        ' point, lin1 is reversed and both chords are rebuilt.
+        If INTP1.retint <> 0 Or IsInnerPT(INTP1, seiten1) = False Then
             ' The swap works on a copy, so the caller's line and Getbisector_3's later calls keep
             ' the ends as given.
             lin1 = New Point2Class With {.x1 = lin1.x1, .y1 = lin1.y1, .x2 = lin1.x2, .y2 = lin1.y2}

@@ -47,6 +47,7 @@ Public Class BisectorTests
     <InlineData(-1, 0, 2, 0, -1, -1, 1, 1, "(0,0)-(-1,-0.4142) (0,0)-(1.4142,0.5858) (0,0)-(0.2426,-0.5858) (0,0)-(-0.1716,0.4142)")>
     <InlineData(-1, 0, 1, 0, 0, -1, 0, 1, "(0,0)-(-0.5,-0.5) (0,0)-(0.5,0.5) (0,0)-(0.5,-0.5) (0,0)-(-0.5,0.5)")>
     <InlineData(0, 0, 0.2, 0.1, 0, 0.1, 0.2, 0, "(0.1,0.05)-(0,0.05) (0.1,0.05)-(0.2,0.05) (0.1,0.05)-(0.1,0.1) (0.1,0.05)-(0.1,0)")>
+    <InlineData(0.04, -0.02, -0.01, 0.03, 0.02, 0.02, -0.02, -0.02, "(0.01,0.01)-(0.01,-0.02) (0.01,0.01)-(0.01,0.0233) (0.01,0.01)-(-0.014,0.01) (0.01,0.01)-(0.025,0.01)")>
     Public Sub GetbisectorBuildsTheSegmentsOfEachPattern(ByVal ax1 As Double, ByVal ay1 As Double, ByVal ax2 As Double, ByVal ay2 As Double,
                                                          ByVal bx1 As Double, ByVal by1 As Double, ByVal bx2 As Double, ByVal by2 As Double,
                                                          ByVal expected As String)
