@@ -1576,6 +1576,9 @@ Module Module_Pririmex_SWBisector
                 ' on the side away from L2ED. The branches below use it to decide whether line2 is
                 ' reversed, so that its start faces line1's start.
                 Dim dot As Double = GetDot_product(tw1.x, tw1.y, subv.x, subv.y)
+                ' With the foot at L2ST, within DST1, v1xr1 and dot hold only rounding error and are
+                ' taken as 0. line2 then runs against line1 when x2 and v1xv2 differ in sign.
+                If IsZeroVec(tw1) Then v1xr1 = 0 : dot = 0
 
                 '二直線の交点が一致していて垂線がおろせないとき
                 '又、両直線が重なっていないとき
@@ -1644,7 +1647,7 @@ Module Module_Pririmex_SWBisector
                     '始点同士交点同士交係
                     '終点同士交点同士交係
                 Else
-                    If dot < 0 Then
+                    If dot < 0 Or (dot = 0 And v1xv2 * x2 < 0) Then
                         line1.x1 = L1ST.x
                         line1.y1 = L1ST.y
                         line1.x2 = L1ED.x
