@@ -1747,16 +1747,18 @@ Module Module_Pririmex_SWBisector
                 '直線として扱いやすいよう２直線に挟まれた領域の端点の内遠い方が２点目になるようにする。
                 '２直線に挟まれた領域とはこの場合、Line_1の延長内の２直線挟み込み内側領域
                 If d1 > d2 Then
-                    ' Both lines are reversed together so line1's start stays paired with line2's
-                    ' start. The start-to-start and end-to-end chords in Getbisector_4 need that
-                    ' pairing.
                     tmp = line1.x1
                     line1.x1 = line1.x2
                     line1.x2 = tmp
                     tmp = line1.y1
                     line1.y1 = line1.y2
                     line1.y2 = tmp
-
+                End If
+                ' In Pattern 6 line2 is reversed with line1, so its start stays paired with line1's.
+                ' In Pattern 4 its own end farther from the intersection becomes x2, so that the
+                ' start-to-start and end-to-end chords in Getbisector_4 join the near ends and the far
+                ' ends on whichever sides of the intersection the lines lie.
+                If (Pattern = 6 And d1 > d2) Or (Pattern = 4 And LengPT(line2.x1, line2.y1, intp.x, intp.y) > LengPT(line2.x2, line2.y2, intp.x, intp.y)) Then
                     tmp = line2.x1
                     line2.x1 = line2.x2
                     line2.x2 = tmp
