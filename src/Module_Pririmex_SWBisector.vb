@@ -1578,7 +1578,10 @@ Module Module_Pririmex_SWBisector
                 Dim dot As Double = GetDot_product(tw1.x, tw1.y, subv.x, subv.y)
                 ' With the foot at L2ST, within DST1, v1xr1 and dot hold only rounding error and are
                 ' taken as 0. line2 then runs against line1 when x2 and v1xv2 differ in sign.
-                If IsZeroVec(tw1) Then v1xr1 = 0 : dot = 0
+                If IsZeroVec(tw1) Then
+                    v1xr1 = 0
+                    dot = 0
+                End If
 
                 '二直線の交点が一致していて垂線がおろせないとき
                 '又、両直線が重なっていないとき
@@ -1758,7 +1761,8 @@ Module Module_Pririmex_SWBisector
                 ' In Pattern 4 its own end farther from the intersection becomes x2, so that the
                 ' start-to-start and end-to-end chords in Getbisector_4 join the near ends and the far
                 ' ends on whichever sides of the intersection the lines lie.
-                If (Pattern = 6 And d1 > d2) Or (Pattern = 4 And LengPT(line2.x1, line2.y1, intp.x, intp.y) > LengPT(line2.x2, line2.y2, intp.x, intp.y)) Then
+                If (Pattern = 6 And d1 > d2) Or _
+                   (Pattern = 4 And LengPT(line2.x1, line2.y1, intp.x, intp.y) > LengPT(line2.x2, line2.y2, intp.x, intp.y)) Then
                     tmp = line2.x1
                     line2.x1 = line2.x2
                     line2.x2 = tmp
