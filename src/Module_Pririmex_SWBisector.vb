@@ -1862,8 +1862,8 @@ Module Module_Pririmex_SWBisector
     Public Sub WriteTempFile(ByVal bisevec() As Point2Class)
         If bisevec Is Nothing Then Exit Sub
         ' Writes only when the Debug setting is "1"; any other value, or none, is reset to "0".
-        ' Each segment is one CSV row with coordinates × 1000, giving millimeters. The temp file
-        ' is overwritten, and write errors are ignored.
+        ' Each segment is one CSV row with coordinates × 1000, giving millimeters, with a decimal
+        ' point in any culture. The temp file is overwritten, and write errors are ignored.
         Dim deb As String = GetSetting("Pririmex_SWBisector", "settings", "Debug", "")
         If deb = "1" Then
             Dim p1 As Point2Class
@@ -1874,7 +1874,7 @@ Module Module_Pririmex_SWBisector
                 For i As Integer = 0 To bisevec.Length - 1
 
                     p1 = bisevec(i)
-                    str = (p1.x1 * 1000).ToString & "," & (p1.y1 * 1000).ToString & "," & (p1.x2 * 1000).ToString & "," & (p1.y2 * 1000).ToString
+                    str = (p1.x1 * 1000).ToString(CultureInfo.InvariantCulture) & "," & (p1.y1 * 1000).ToString(CultureInfo.InvariantCulture) & "," & (p1.x2 * 1000).ToString(CultureInfo.InvariantCulture) & "," & (p1.y2 * 1000).ToString(CultureInfo.InvariantCulture)
                     sw.WriteLine(str)
                 Next
                 '閉じる

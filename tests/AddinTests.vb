@@ -34,18 +34,26 @@ Public Class AddinTests
         Assert.Equal(New Object() {segs(2), segs(0), segs(1)}, relation.Item2)
     End Sub
 
+    ' de-DE writes decimal commas by default, which the rows must not take.
     <Theory>
-    <InlineData("1", True)>
-    <InlineData("0", False)>
-    Public Sub DebugSettingWritesTheDrawnSegmentsInMillimeters(ByVal debug As String, ByVal written As Boolean)
+    <InlineData("1", True, "")>
+    <InlineData("1", True, "de-DE")>
+    <InlineData("0", False, "")>
+    Public Sub DebugSettingWritesTheDrawnSegmentsInMillimeters(ByVal debug As String, ByVal written As Boolean, ByVal culture As String)
         Dim csv As String = IO.Path.GetTempPath() & "Pririmex_SWBisector.csv"
+        Dim userCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         IO.File.Delete(csv)
         SaveSetting("Pririmex_SWBisector", "settings", "Debug", debug)
-        BisectTwoLines()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(culture)
+        Try
+            BisectTwoLines()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = userCulture
+        End Try
         Assert.Equal(written, IO.File.Exists(csv))
         If Not written Then Exit Sub
         Dim row As String = Assert.Single(IO.File.ReadAllLines(csv))
-        Dim mm() As Double = row.Split(","c).Select(Function(v) Double.Parse(v)).ToArray()
+        Dim mm() As Double = row.Split(","c).Select(Function(v) Double.Parse(v, Globalization.CultureInfo.InvariantCulture)).ToArray()
         Assert.Equal({0, 0, 6.667, 6.667}, mm.Select(Function(v) Math.Round(v, 3)))
     End Sub
 
