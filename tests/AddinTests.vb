@@ -34,7 +34,7 @@ Public Class AddinTests
         Assert.Equal(New Object() {segs(2), segs(0), segs(1)}, relation.Item2)
     End Sub
 
-    ' de-DE writes decimal commas by default, which the rows must not take.
+    ' de-DE formats numbers with a decimal comma; the rows must still use a decimal point.
     <Theory>
     <InlineData("1", True, "")>
     <InlineData("1", True, "de-DE")>
