@@ -929,8 +929,7 @@ Module Module_Pririmex_SWBisector
             IsInnerP2 = 2
             If retBool Then Exit Function
         End If
-        ' CInt(True) is -1 in Visual Basic, so this tests whether IsInnerPT returned True.
-        If CInt(IsInnerPT(intp, lin)) < 0 Then
+        If IsInnerPT(intp, lin) Then
             IsInnerP2 = 1
         Else : IsInnerP2 = 0
         End If
