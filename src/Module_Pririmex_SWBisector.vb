@@ -234,10 +234,10 @@ Module Module_Pririmex_SWBisector
             ' Nothing entries are dropped, so the result can be shorter than the input. If every
             ' entry is Nothing, the function returns Nothing.
             If PTArray(i) Is Nothing Then Continue For
-            ' Sketch coordinates are meters, and 0.005 equals Minimum_Length × 0.001. A segment of
+            ' Sketch coordinates are meters, so Minimum_Length × 0.001 is 0.005 m. A segment of
             ' 5 mm or less, including exactly 5 mm, is rebuilt from its start point to 5 mm in the
             ' same direction. Example: (0,0)-(0.002,0) becomes (0,0)-(0.005,0).
-            If Math.Sqrt((PTArray(i).x1 - PTArray(i).x2) ^ 2 + (PTArray(i).y1 - PTArray(i).y2) ^ 2) <= 0.005 Then
+            If Math.Sqrt((PTArray(i).x1 - PTArray(i).x2) ^ 2 + (PTArray(i).y1 - PTArray(i).y2) ^ 2) <= Minimum_Length * 0.001 Then
                 '短い
                 K2L.x = PTArray(i).x2 - PTArray(i).x1
                 K2L.y = PTArray(i).y2 - PTArray(i).y1
