@@ -901,21 +901,18 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getdistance2D(ByVal p1 As Point3DClass, ByVal p2 As Point3DClass) As Double
-        Dim Dist1 As Double = Math.Sqrt((p2.x - p1.x) ^ 2 + (p2.y - p1.y) ^ 2)
-        Return Dist1
+        Return Math.Sqrt((p2.x - p1.x) ^ 2 + (p2.y - p1.y) ^ 2)
     End Function
 
     Public Function GetCross_Product(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double) As Double
         ' Positive when the second vector lies counterclockwise from the first. Example: (1,0) and
         ' (0,1) give 1.
-        Dim cross_p As Double = x1 * y2 - x2 * y1
-        Return cross_p
+        Return x1 * y2 - x2 * y1
     End Function
 
 
     Public Function GetDot_product(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double) As Double
-        Dim dot_p As Double = x1 * x2 + y1 * y2
-        Return dot_p
+        Return x1 * x2 + y1 * y2
     End Function
 
     '点が直線上にあるかを調べる、0で無関係、1でLine_1内、2で端点と一致
@@ -940,7 +937,6 @@ Module Module_Pririmex_SWBisector
         ' A -5 passes through. The -4 and -1 codes from Interp_lin_lin are always replaced below
         ' with 1 or -1.
         If INTP.retint = -5 Then
-            INTP.retint = -5
             Return INTP
         End If
         ' Ends count as outside, so a crossing exactly at a segment end gives -1.
@@ -1808,18 +1804,13 @@ Module Module_Pririmex_SWBisector
 
     Function LengVec(ByVal vec As Point3DClass) As Double
 
-        Dim W1 As Double = Math.Sqrt(vec.x ^ 2 + vec.y ^ 2)
-
-
-        Return W1
+        Return Math.Sqrt(vec.x ^ 2 + vec.y ^ 2)
 
     End Function
 
     Function LengPT(ByVal p1x As Double, ByVal p1y As Double, ByVal p2x As Double, ByVal p2y As Double) As Double
 
-        Dim W1 As Double = Math.Sqrt((p2x - p1x) ^ 2 + (p2y - p1y) ^ 2)
-
-        Return W1
+        Return Math.Sqrt((p2x - p1x) ^ 2 + (p2y - p1y) ^ 2)
     End Function
 
     Function AddVec(ByVal vec1 As Point3DClass, ByVal vec2 As Point3DClass) As Point3DClass
