@@ -30,7 +30,6 @@ Module Module_Pririmex_SWBisector
         Dim swSelMgr As SolidWorks.Interop.sldworks.SelectionMgr = Nothing
         Dim swSketchMgr As SldWorks.SketchManager = Nothing
         Dim selCount As Integer
-        Dim swSketchSeg As SldWorks.SketchSegment = Nothing
         Dim swSketchSeg2 As SldWorks.SketchSegment = Nothing
         Dim selArray() As SldWorks.SketchSegment = Nothing
         Dim docType As Integer
@@ -66,7 +65,6 @@ Module Module_Pririmex_SWBisector
                 swSketchLine = Lsketchlines(i)
                 LswStapts(i) = swSketchLine.GetStartPoint2
                 LswEndPts(i) = swSketchLine.GetEndPoint2
-                swSketchLine = swSketchSeg
             Next i
 
             Dim Rline_1 As Point2Class = Nothing
@@ -182,8 +180,6 @@ Module Module_Pririmex_SWBisector
 
     '選択された直線群から二等分線を作る。
     Public Function Getbisector(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass, ByVal Pattern As Integer) As Point2Class()
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
         Dim C1 As Point2Class = Nothing
         Dim BiPoint() As Point2Class
 
@@ -256,10 +252,7 @@ Module Module_Pririmex_SWBisector
                 ReDim Preserve ret(S_num)
                 ret(S_num) = SA
                 SA = Nothing
-                Dim len1 As Double = Math.Sqrt((ret(S_num).x1 - ret(S_num).x2) ^ 2 + (ret(S_num).y1 - ret(S_num).y2) ^ 2)
             Else
-                Dim SA1 As New Point2Class
-                SA1 = PTArray(i)
                 S_num += 1
                 ReDim Preserve ret(S_num)
                 ret(S_num) = PTArray(i)
@@ -272,11 +265,6 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getbisector_1(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
-        Dim lin1_vect(1) As Double
-        Dim lin2_vect(1) As Double
         '共通の起点同士
         '求める角度範囲の動径ベクトルを描く
 
@@ -353,24 +341,9 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getbisector_2(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
         Dim lin1_P1(1) As Double
         Dim lin2_P2(1) As Double
         '平行の時つくる
-        Dim LPA1 As New Point3DClass
-        Dim LPS As New Point3DClass
-        Dim LPE As New Point3DClass
-        LPS.x = lin1.x1
-        LPS.y = lin1.y1
-        LPE.x = lin1.x2
-        LPE.y = lin1.y2
-        LPA1.x = lin2.x1
-        LPA1.y = lin2.y1
-
-        Dim PerpP As Point3DClass = Perp_point(LPA1, LPS, LPE)
-        Dim Dist1 As Double = Getdistance2D(LPA1, PerpP)
         ' The result joins the midpoint of the two starts to the midpoint of the two ends. It
         ' therefore needs lin2's start to face lin1's start. Example: (0,0)-(1,0) and
         ' (0,0.2)-(1,0.2) give (0,0.1)-(1,0.1).
@@ -387,9 +360,6 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getbisector_4(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
         '共通端点
         '求める角度範囲の動径ベクトルを描く
 
@@ -529,12 +499,6 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getbisector_61(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass, ByVal Flag0 As Integer) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
-        Dim lin1_vect(1) As Double
-        Dim lin2_vect(1) As Double
-        Dim L8Point(1) As Point2Class
         '終点の点同士
         '求める角度範囲の動径ベクトルを描く
 
@@ -641,9 +605,6 @@ Module Module_Pririmex_SWBisector
 
     Public Function Getbisector_51(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass, _
                                    ByVal Flag0 As Integer) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
         '終点の点と始点の点を求める角度範囲の動径ベクトルを描く
 
         '内積求めるangle求めるdegree
@@ -740,13 +701,8 @@ Module Module_Pririmex_SWBisector
     End Function
 
     Public Function Getbisector_30(ByVal lin1 As Point2Class, ByVal lin2 As Point2Class, ByVal pa1 As Point3DClass, ByVal Flag0 As Integer, ByVal Flag1 As Integer) As Point2Class
-        Dim v1 As New Point2Class
-        Dim v2 As New Point2Class
-
         Dim LinMutch As Point2Class = Nothing
         Dim LinUnmutch As Point2Class = Nothing
-        Dim lin1_vect(1) As Double
-        Dim lin2_vect(1) As Double
         '終点の点同士
         '求める角度範囲の動径ベクトルを描く
 
@@ -1104,7 +1060,6 @@ Module Module_Pririmex_SWBisector
         Dim L2 As New Point3DClass
         Dim K3 As New Point2Class
         Dim MouseP As New Point2Class
-        Dim retP As New Point3DClass
 
         svek1 = p3.x - p2.x
         sveL = p3.y - p2.y
@@ -1296,8 +1251,6 @@ Module Module_Pririmex_SWBisector
         Dim L2ST As New Point3DClass
         Dim L2ED As New Point3DClass
 
-        Dim p1 As New Point2Class
-        Dim p2 As New Point2Class
         Dim tw1 As New Point3DClass
 
         Dim tmpP1 As New Point3DClass
@@ -1305,12 +1258,9 @@ Module Module_Pririmex_SWBisector
         Dim tmpP3 As New Point3DClass
         Dim tmpP4 As New Point3DClass
 
-        Dim L1len As Double
-        Dim L2len As Double
         Dim LineArray(1) As Point2Class
         Dim line1 As New Point2Class
         Dim line2 As New Point2Class
-        Dim tmpP As New Point3DClass
 
         Dim dir1 As New Point3DClass
         Dim dir2 As New Point3DClass
@@ -1318,7 +1268,6 @@ Module Module_Pririmex_SWBisector
         Dim tmpP5 As New Point3DClass
         Dim tmpP6 As New Point3DClass
         Dim tm3 As New Point3DClass
-        Dim uv1 As New Point3DClass
         Dim rev1 As New Point3DClass
 
         Dim parallel As Boolean = False
@@ -1349,7 +1298,6 @@ Module Module_Pririmex_SWBisector
         dir1 = UnitVec(SubstVec(L1ED, L1ST))
         dir2 = UnitVec(SubstVec(L2ED, L2ST))
 
-        Dim vrev12 As Point3DClass = ReverseVec(dir1)
         '逆向き
 
         rev1 = ReverseVec(dir2)
@@ -1563,8 +1511,6 @@ Module Module_Pririmex_SWBisector
                 '外積 ax1*bx2-bx1*ax2
                 Dim x2 As Double = GetCross_Product(tmpP5.x, tmpP5.y, tm3.x, tm3.y)
 
-                Dim len_v1 As Double = LengVec(tw1)
-                Dim len_v2 As Double = LengVec(tm3)
                 Dim subv As Point3DClass = SubstVec(tw1, tm3)
 
                 ' dot is positive unless the foot of the perpendicular lies at L2ST or beyond it,
