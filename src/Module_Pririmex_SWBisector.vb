@@ -40,7 +40,7 @@ Module Module_Pririmex_SWBisector
         Dim LswStapts(1) As SldWorks.SketchPoint
         Dim LswEndPts(1) As SldWorks.SketchPoint
         Dim Pattern As Integer
-        Dim Bison() As Point2Class
+        Dim Rlines() As Point2Class
         Dim Line_1 As New Point2Class
         Dim Line_2 As New Point2Class
         Dim intp As New Point3DClass
@@ -81,22 +81,22 @@ Module Module_Pririmex_SWBisector
 
             ' PresetLine fills intp and Pattern by reference. Nothing means both lines lie on one
             ' line.
-            Bison = PresetLine(Line_1, Line_2, intp, Pattern)
-            If Bison Is Nothing Then
+            Rlines = PresetLine(Line_1, Line_2, intp, Pattern)
+            If Rlines Is Nothing Then
                 MessageBox.Show("選択した2直線が同一直線上にあります", DlgTitle, MessageBoxButtons.OK)
                 Exit Sub
             End If
 
             Rline_1 = New Point2Class
             Rline_2 = New Point2Class
-            Rline_1.x1 = Bison(0).x1
-            Rline_1.y1 = Bison(0).y1
-            Rline_1.x2 = Bison(0).x2
-            Rline_1.y2 = Bison(0).y2
-            Rline_2.x1 = Bison(1).x1
-            Rline_2.y1 = Bison(1).y1
-            Rline_2.x2 = Bison(1).x2
-            Rline_2.y2 = Bison(1).y2
+            Rline_1.x1 = Rlines(0).x1
+            Rline_1.y1 = Rlines(0).y1
+            Rline_1.x2 = Rlines(0).x2
+            Rline_1.y2 = Rlines(0).y2
+            Rline_2.x1 = Rlines(1).x1
+            Rline_2.y1 = Rlines(1).y1
+            Rline_2.x2 = Rlines(1).x2
+            Rline_2.y2 = Rlines(1).y2
 
             BiVector = Getbisector(Rline_1, Rline_2, intp, Pattern)
             ' This stop shows no message.
