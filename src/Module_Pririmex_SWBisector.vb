@@ -726,7 +726,7 @@ Module Module_Pririmex_SWBisector
         Dim p_kyori2x As Double
         Dim p_kyori2y As Double
         ' Records which end of lin1 gave the direction: 1 for the start, 2 for the end.
-        Dim Line_length As Integer
+        Dim FarEnd As Integer
         p_kyori1x = lin1.x1 - pa1.x
         p_kyori1y = lin1.y1 - pa1.y
         p_kyori1 = Math.Sqrt(p_kyori1x ^ 2 + p_kyori1y ^ 2)
@@ -736,11 +736,11 @@ Module Module_Pririmex_SWBisector
         If p_kyori1 > p_kyori2 Then
             lin1_va = p_kyori1x
             lin1_vb = p_kyori1y
-            Line_length = 1
+            FarEnd = 1
         Else
             lin1_va = p_kyori2x
             lin1_vb = p_kyori2y
-            Line_length = 2
+            FarEnd = 2
         End If
 
         p_kyori1x = lin2.x1 - pa1.x
@@ -766,7 +766,7 @@ Module Module_Pririmex_SWBisector
         ' Flag0 1 halves the supplementary angle π - angleBA instead.
         If Flag0 = 1 Then
             angleBA = Math.PI - angleBA
-            If Line_length = 1 Then
+            If FarEnd = 1 Then
                 lin1_va = lin1.x2 - pa1.x
                 lin1_vb = lin1.y2 - pa1.y
             Else
