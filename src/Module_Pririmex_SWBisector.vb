@@ -1251,7 +1251,7 @@ Module Module_Pririmex_SWBisector
         Dim L2ST As New Point3DClass
         Dim L2ED As New Point3DClass
 
-        Dim tw1 As New Point3DClass
+        Dim r1 As New Point3DClass
 
         Dim tmpP1 As New Point3DClass
         Dim tmpP2 As New Point3DClass
@@ -1265,9 +1265,9 @@ Module Module_Pririmex_SWBisector
         Dim dir1 As New Point3DClass
         Dim dir2 As New Point3DClass
 
-        Dim tmpP5 As New Point3DClass
-        Dim tmpP6 As New Point3DClass
-        Dim tm3 As New Point3DClass
+        Dim v1 As New Point3DClass
+        Dim v2 As New Point3DClass
+        Dim r2 As New Point3DClass
         Dim rev1 As New Point3DClass
 
         Dim parallel As Boolean = False
@@ -1495,31 +1495,31 @@ Module Module_Pririmex_SWBisector
                 Return LineArray
 
             Else
-                tmpP5.x = L1ST.x - tmpP1.x
-                tmpP5.y = L1ST.y - tmpP1.y
+                v1.x = L1ST.x - tmpP1.x
+                v1.y = L1ST.y - tmpP1.y
 
-                tmpP6.x = L1ED.x - tmpP1.x
-                tmpP6.y = L1ED.y - tmpP1.y
+                v2.x = L1ED.x - tmpP1.x
+                v2.y = L1ED.y - tmpP1.y
 
-                tw1.x = L2ST.x - tmpP1.x
-                tw1.y = L2ST.y - tmpP1.y
+                r1.x = L2ST.x - tmpP1.x
+                r1.y = L2ST.y - tmpP1.y
 
-                tm3.x = L2ED.x - tmpP1.x
-                tm3.y = L2ED.y - tmpP1.y
-                Dim v1xv2 As Double = GetCross_Product(tmpP5.x, tmpP5.y, tmpP6.x, tmpP6.y)
-                Dim v1xr1 As Double = GetCross_Product(tmpP5.x, tmpP5.y, tw1.x, tw1.y)
+                r2.x = L2ED.x - tmpP1.x
+                r2.y = L2ED.y - tmpP1.y
+                Dim v1xv2 As Double = GetCross_Product(v1.x, v1.y, v2.x, v2.y)
+                Dim v1xr1 As Double = GetCross_Product(v1.x, v1.y, r1.x, r1.y)
                 '外積 ax1*bx2-bx1*ax2
-                Dim x2 As Double = GetCross_Product(tmpP5.x, tmpP5.y, tm3.x, tm3.y)
+                Dim v1xr2 As Double = GetCross_Product(v1.x, v1.y, r2.x, r2.y)
 
-                Dim subv As Point3DClass = SubstVec(tw1, tm3)
+                Dim subv As Point3DClass = SubstVec(r1, r2)
 
                 ' dot is positive unless the foot of the perpendicular lies at L2ST or beyond it,
                 ' on the side away from L2ED. The branches below use it to decide whether line2 is
                 ' reversed, so that its start faces line1's start.
-                Dim dot As Double = GetDot_product(tw1.x, tw1.y, subv.x, subv.y)
+                Dim dot As Double = GetDot_product(r1.x, r1.y, subv.x, subv.y)
                 ' With the foot at L2ST, within DST1, v1xr1 and dot hold only rounding error and are
-                ' taken as 0. line2 then runs against line1 when x2 and v1xv2 differ in sign.
-                If IsZeroVec(tw1) Then
+                ' taken as 0. line2 then runs against line1 when v1xr2 and v1xv2 differ in sign.
+                If IsZeroVec(r1) Then
                     v1xr1 = 0
                     dot = 0
                 End If
@@ -1591,7 +1591,7 @@ Module Module_Pririmex_SWBisector
                     '始点同士交点同士交係
                     '終点同士交点同士交係
                 Else
-                    If dot < 0 Or (dot = 0 And v1xv2 * x2 < 0) Then
+                    If dot < 0 Or (dot = 0 And v1xv2 * v1xr2 < 0) Then
                         line1.x1 = L1ST.x
                         line1.y1 = L1ST.y
                         line1.x2 = L1ED.x
