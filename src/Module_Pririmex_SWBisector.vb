@@ -1053,30 +1053,30 @@ Module Module_Pririmex_SWBisector
         ' Returns the foot of the perpendicular from p1 to the infinite line through p2 and p3.
         ' Example: p1 (0,1), p2 (0,0), p3 (2,0) give (0,0). When p1 lies on that line the foot is
         ' p1 itself, which PresetLine uses to test whether an end touches the other line.
-        Dim svek1 As Double
-        Dim sveL As Double
+        Dim dx As Double
+        Dim dy As Double
 
         Dim L1 As New Point3DClass
         Dim L2 As New Point3DClass
-        Dim K3 As New Point2Class
-        Dim MouseP As New Point2Class
+        Dim PerpLine As New Point2Class
+        Dim BaseLine As New Point2Class
 
-        svek1 = p3.x - p2.x
-        sveL = p3.y - p2.y
+        dx = p3.x - p2.x
+        dy = p3.y - p2.y
         ' cos(π/2) is not exactly zero in floating point, so this is (-dy, dx) up to a tiny error.
-        L1.x = Math.Cos(Math.PI / 2) * svek1 - Math.Sin(Math.PI / 2) * sveL
-        L1.y = Math.Cos(Math.PI / 2) * sveL + Math.Sin(Math.PI / 2) * svek1
+        L1.x = Math.Cos(Math.PI / 2) * dx - Math.Sin(Math.PI / 2) * dy
+        L1.y = Math.Cos(Math.PI / 2) * dy + Math.Sin(Math.PI / 2) * dx
         L2.x = p1.x + L1.x
         L2.y = p1.y + L1.y
-        K3.x1 = p1.x
-        K3.y1 = p1.y
-        K3.x2 = L2.x
-        K3.y2 = L2.y
-        MouseP.x1 = p2.x
-        MouseP.y1 = p2.y
-        MouseP.x2 = p3.x
-        MouseP.y2 = p3.y
-        Perp_point = Interp_lin_lin(K3, MouseP)
+        PerpLine.x1 = p1.x
+        PerpLine.y1 = p1.y
+        PerpLine.x2 = L2.x
+        PerpLine.y2 = L2.y
+        BaseLine.x1 = p2.x
+        BaseLine.y1 = p2.y
+        BaseLine.x2 = p3.x
+        BaseLine.y2 = p3.y
+        Perp_point = Interp_lin_lin(PerpLine, BaseLine)
     End Function
 
 
